@@ -2624,7 +2624,7 @@ ReturnFault:
                             Exit For
                         End If
 
-                        If _XML.NodeList_GetBlockByName2Read(xdoc, prefixTag("Address"), 0, xblock) Then
+                        If _XML.NodeList_GetBlockByName2Read(xdoc, prefixTag("Address"), index, xblock) Then
                             If _XML.NodeList_GetNodeValueInBlock(xdoc, prefixTag("StreetLines"), 0, xblock, tempValue) Then
                                 addrMulti(index) = tempValue
                                 ' The second street line is appended without checking its lookup,
