@@ -6,7 +6,7 @@ Module _Controls
     ''' <summary>
     ''' The line break between the lines of an address or a message.
     ''' </summary>
-    Public ReadOnly vbCr_ As String = vbCrLf
+    Public Const vbCr_ As String = vbCrLf
 
     ''' <summary>
     ''' Case does not matter: a reply's "SUCCESS" contains "Success". Nothing contains nothing.

@@ -10,6 +10,7 @@ Imports Xunit
 ''' setup and objects, against one carrier stand-in started on a free loopback port.
 ''' </summary>
 Public Class JobsTests
+    Implements IDisposable
 
     Private Shared ReadOnly ServerURL As String = StartStandIn()
     Private ReadOnly m_Library As New Interop.frmLabelPreview()
@@ -28,6 +29,10 @@ Public Class JobsTests
 
     Public Sub New()
         IO.Directory.CreateDirectory(m_Setup.Path_SaveDocXML)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.Directory.Delete(m_Setup.Path_SaveDocXML, True)
     End Sub
 
     Private Function SavedFile(ByVal name As String) As String

@@ -50,7 +50,7 @@ Public Class Server
                 answer = Requests.Answer(CType(request.GetElementsByTagName("Body", "*")(0).SelectSingleNode("*"), XmlElement)).OuterXml
             Catch ex As Exception
                 status = 400
-                answer = "Not a SOAP request: " & ex.Message
+                answer = "The request could not be answered: " & ex.Message
             End Try
 
             Dim body As Byte() = Text.Encoding.UTF8.GetBytes(answer)

@@ -6,7 +6,7 @@ Imports System.Xml
 ''' version at the end of the request's namespace ("v3" for .../ship/v3). HighestSeverity comes
 ''' first and rises with each notification; the notifications follow it.
 ''' </summary>
-Public Class Reply
+Class Reply
 
     Private Shared ReadOnly Severities As String() = {"SUCCESS", "NOTE", "WARNING", "ERROR"}
 

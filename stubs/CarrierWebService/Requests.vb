@@ -7,7 +7,7 @@ Imports System.Xml
 ''' the rates and transit times, and the tracking numbers it issues are kept in memory until they
 ''' are deleted; the ground ones also wait for the next close.
 ''' </summary>
-Public Module Requests
+Module Requests
 
     Private Class Tariff
         Public ReadOnly Base As Double, PerPound As Double, TransitDays As Integer
@@ -160,7 +160,7 @@ Public Module Requests
             Dim proposed As XmlElement
             Dim changes As String = "MODIFIED_TO_ACHIEVE_MATCH"
 
-            If fields(0) = street AndAlso fields(2) = Value(address, "City") Then
+            If fields(0) = street Then
                 changes = "NO_CHANGES"
             ElseIf String.Equals(fields(0), street, StringComparison.OrdinalIgnoreCase) Then
                 changes = "NORMALIZED"
@@ -241,14 +241,15 @@ Public Module Requests
         Dim service As String = Value(request, "Service")
         Dim origin As XmlElement = Node(request, "Origin")
         Dim destination As XmlElement = Node(request, "Destination")
-        Dim reason As String = Unavailable(service, origin, destination, ShipDate(Value(request, "ShipDate")))
+        Dim shipDay As Date = ShipDate(Value(request, "ShipDate"))
+        Dim reason As String = Unavailable(service, origin, destination, shipDay)
 
         If reason.Length <> 0 Then
             reply.Notify("ERROR", reason)
         Else
             Dim options As XmlElement = reply.Add(reply.Root, "Options")
             reply.Add(options, "Service", service)
-            AddDelivery(reply, options, service, TransitDays(service, Zone(origin, destination)), ShipDate(Value(request, "ShipDate")))
+            AddDelivery(reply, options, service, TransitDays(service, Zone(origin, destination)), shipDay)
         End If
     End Sub
 
