@@ -231,8 +231,9 @@ Module Requests
         If Tariffs(service).TransitDays = 0 Then
             reply.Add(parent, "TransitTime", TransitTimes(days - 1))
         Else
-            reply.Add(parent, "DeliveryDate", DeliveryDate(shipDay, days).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
-            reply.Add(parent, "DeliveryDay", DeliveryDate(shipDay, days).DayOfWeek.ToString().ToUpperInvariant())
+            Dim delivery As Date = DeliveryDate(shipDay, days)
+            reply.Add(parent, "DeliveryDate", delivery.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture))
+            reply.Add(parent, "DeliveryDay", delivery.DayOfWeek.ToString().ToUpperInvariant())
         End If
     End Sub
 
