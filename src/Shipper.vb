@@ -19,6 +19,8 @@ Module Shipper
 
     Public Function Load_ContactInfo(ByVal path2db As String) As Boolean
         Try
+            ' A record disposed by DisposeContactObjectInfo is made anew.
+            If m_Shipper Is Nothing Then m_Shipper = New _baseContact
             m_Shipper.ContactID = 1
             m_Shipper.CompanyName = "Sample Shipping Co"
             m_Shipper.FName = "John"
@@ -34,6 +36,7 @@ Module Shipper
             m_Shipper.Tel = "555-555-0100"
             m_Shipper.Fax = "555-555-0101"
             m_Shipper.Email = "shipping@company.example"
+            Return True
 
         Catch ex As Exception
             error_DebugPint("Load_ContactInfo", ex.Message)

@@ -200,9 +200,10 @@ Public Class _baseCarrierService
         Try
             For sequenceNumber As Integer = 0 To m_SurchargeList.Count - 1
                 objHold = m_SurchargeList(sequenceNumber)
-                objSurcharges = objHold
-
-                Return Not objSurcharges Is Nothing
+                If Not objHold Is Nothing AndAlso objHold.Name = serviceABBR Then
+                    objSurcharges = objHold
+                    Return True
+                End If
             Next
         Catch aerr As Exception
             error_DebugPint("3 Read_Surcharges", aerr.Message)

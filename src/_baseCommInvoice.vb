@@ -222,9 +222,10 @@ Public Class _baseCommInvoice
         Try
             For sequenceNumber As Integer = 0 To m_CommoditiesList.Count - 1
                 objHold = m_CommoditiesList(sequenceNumber)
-                objItem = objHold
-
-                Return Not objItem Is Nothing
+                If Not objHold Is Nothing AndAlso objHold.Item_Code = serviceABBR Then
+                    objItem = objHold
+                    Return True
+                End If
             Next
         Catch aerr As Exception
             error_DebugPint("3 Read_Surcharges", aerr.Message)

@@ -41,6 +41,8 @@ Public Class frmLabelPreview
 #Region " Test FedEx Server Function for Replying Shipment Request "
 
     Private Sub frmLabelPreview_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        ' The Load test runs in a Debug build only: a Release build, the one users get, runs none.
+#If DEBUG Then
         Try
 
             MsgBox("frmLabelPreview_Load event Fired!!!")
@@ -89,6 +91,7 @@ Public Class frmLabelPreview
         Catch ex As Exception
             error_DebugPint("frmLabelPreview_Load", ex.ToString)
         End Try
+#End If
 
     End Sub
 
@@ -152,7 +155,7 @@ Public Class frmLabelPreview
                                 _Debug.Print2File("Sent HttpWebRequest(xdoc, FedEx_Data2XML.Connect2ServerURL, response)", _
                                         "C:\RaldeVia\FedEx\RegisterUser.log")
 
-                                _Debug.Print2File("Response: " & response, _
+                                _Debug.Print2File("Response received", _
                                         "C:\RaldeVia\FedEx\RegisterUser.log")
 
                                 ' The reply replaces the request in the same XmlDocument. A reply

@@ -47,12 +47,15 @@ Public Class JobsTests
     End Function
 
     <Fact>
-    Public Sub RegisterUserGetsKeyAndPassword()
+    Public Sub RegisterUserGetsKeyAndPasswordAndLogsNoPassword()
         Dim userKey As String = "", userPass As String = "", response As String = ""
+        Dim logFile As String = "C:/RaldeVia/FedEx/RegisterUser.log"
+        Dim logged As Integer = If(IO.File.Exists(logFile), IO.File.ReadAllText(logFile).Length, 0)
 
         Assert.True(m_Library.Request_RegisterUser_Data(m_Setup, Host.Shipper(), userKey, userPass, response))
         Assert.Equal(16, userKey.Length)
         Assert.Equal(25, userPass.Length)
+        Assert.DoesNotContain(userPass, IO.File.ReadAllText(logFile).Substring(logged))
     End Sub
 
     <Fact>
