@@ -478,16 +478,11 @@ Module FedEx_XML
                 ByRef xBlock As Xml.XmlElement _
             ) As Boolean
 
-        Dim tinNo As String
-        Dim tinType As String
-
         If objShipment.CarrierService.IsDomestic Then
             Return createComplexType_Party(xdoc, xParent, "Recipient", objShipment.ShipToContact, String.Empty, String.Empty, String.Empty)
         Else
             If _Controls.Contains(FedEx_Data2XML.PaymentType, "Recipient") Then
-                tinNo = objShipment.CommInvoice.IDTinNo
-                tinType = objShipment.CommInvoice.IDTinType
-                Return createComplexType_Party(xdoc, xParent, "Recipient", objShipment.ShipToContact, String.Empty, tinType, tinNo)
+                Return createComplexType_Party(xdoc, xParent, "Recipient", objShipment.ShipToContact, String.Empty, objShipment.CommInvoice.IDTinType, objShipment.CommInvoice.IDTinNo)
             Else
                 Return createComplexType_Party(xdoc, xParent, "Recipient", objShipment.ShipToContact, String.Empty, String.Empty, String.Empty)
             End If
@@ -505,17 +500,12 @@ Module FedEx_XML
                 ByRef xBlock As Xml.XmlElement _
             ) As Boolean
 
-        Dim tinNo As String
-        Dim tinType As String
-
         If objShipment.CarrierService.IsDomestic Then
             Return createComplexType_Party(xdoc, xParent, "Shipper", objShipment.ShipFromContact, String.Empty, String.Empty, String.Empty)
         Else
             If _Controls.Contains(FedEx_Data2XML.PaymentType, "Third") Or _
                _Controls.Contains(FedEx_Data2XML.PaymentType, "Party") Then
-                tinNo = objShipment.CommInvoice.IDTinNo
-                tinType = objShipment.CommInvoice.IDTinType
-                Return createComplexType_Party(xdoc, xParent, "Shipper", objShipment.ShipFromContact, String.Empty, tinType, tinNo)
+                Return createComplexType_Party(xdoc, xParent, "Shipper", objShipment.ShipFromContact, String.Empty, objShipment.CommInvoice.IDTinType, objShipment.CommInvoice.IDTinNo)
             Else
                 Return createComplexType_Party(xdoc, xParent, "Shipper", objShipment.ShipFromContact, String.Empty, String.Empty, String.Empty)
             End If

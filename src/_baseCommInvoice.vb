@@ -259,7 +259,6 @@ Public Class _baseCommInvoice
 
 
                 For x = 0 To m_CommoditiesList.Count - 1
-                    itemData = New _baseCommodities
                     itemData = m_CommoditiesList.Item(x)
                     hold += itemData.Item_CustomsValue
                 Next x

@@ -178,8 +178,7 @@ Public Class _baseContact
     Public Property FNameLName() As String
         ' Get the First name, last name with a space in between.
         Get
-            Dim retName As String = String.Format("{0} {1}", m_FName, m_LName)
-            Return retName.Trim
+            Return String.Format("{0} {1}", m_FName, m_LName).Trim
         End Get
         Set(ByVal Value As String)
         End Set
@@ -193,8 +192,7 @@ Public Class _baseContact
     Public Property LNameFName() As String
         ' Get the Last name, first name with a comma in between.
         Get
-            Dim retName As String = String.Format("{0}, {1}", m_LName, m_FName)
-            Return _Controls.TrimAChar(retName, ",")
+            Return _Controls.TrimAChar(String.Format("{0}, {1}", m_LName, m_FName), ",")
         End Get
         Set(ByVal Value As String)
         End Set

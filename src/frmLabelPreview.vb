@@ -486,7 +486,7 @@ Public Class frmLabelPreview
 
                                         ' Numbers are joined with a dash and have no leading dash:
                                         ' slot 1 values 111 then 222 give "111-222".
-                                        If CBool(multiTrackingNo.Length = 0) Then
+                                        If multiTrackingNo.Length = 0 Then
                                             multiTrackingNo = arrTrackingNos(1)
                                         Else
                                             multiTrackingNo = String.Format("{0}-{1}", multiTrackingNo, arrTrackingNos(1))
