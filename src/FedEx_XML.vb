@@ -785,18 +785,18 @@ Module FedEx_XML
 
         Dim blnReturn As Boolean = False
         Dim xblockChild As Xml.XmlElement = Nothing
-        Dim isSuccess1 As Boolean = False
+        Dim isSuccess As Boolean = False
 
         If _XML.Element_CreateChild(xdoc, "RateRequestPackageSummary", xParent, xBlock) Then
 
             If _XML.Element_CreateChild_WithValue(xdoc, "PieceCount", packageSequenceNo.ToString, xBlock) Then
                 If _XML.Element_CreateChild(xdoc, "TotalWeight", xBlock, xblockChild) Then
                     If _XML.Element_CreateChild_WithValue(xdoc, "Units", "LB", xblockChild) Then
-                        isSuccess1 = _XML.Element_CreateChild_WithValue(xdoc, "Value", objShipment.PackageDetails.Weight_LBs.ToString, xblockChild)
+                        isSuccess = _XML.Element_CreateChild_WithValue(xdoc, "Value", objShipment.PackageDetails.Weight_LBs.ToString, xblockChild)
                     End If
                 End If
 
-                If isSuccess1 Then
+                If isSuccess Then
                     If 0 <> objShipment.PackageDetails.Dim_Length AndAlso _
                        0 <> objShipment.PackageDetails.Dim_Width AndAlso _
                        0 <> objShipment.PackageDetails.Dim_Height Then
@@ -804,7 +804,7 @@ Module FedEx_XML
                             If _XML.Element_CreateChild_WithValue(xdoc, "Length", objShipment.PackageDetails.Dim_Length.ToString, xblockChild) Then
                                 If _XML.Element_CreateChild_WithValue(xdoc, "Width", objShipment.PackageDetails.Dim_Width.ToString, xblockChild) Then
                                     If _XML.Element_CreateChild_WithValue(xdoc, "Height", objShipment.PackageDetails.Dim_Height.ToString, xblockChild) Then
-                                        isSuccess1 = _XML.Element_CreateChild_WithValue(xdoc, "Units", "IN", xblockChild)
+                                        isSuccess = _XML.Element_CreateChild_WithValue(xdoc, "Units", "IN", xblockChild)
                                     End If
                                 End If
                             End If
@@ -812,15 +812,15 @@ Module FedEx_XML
                     End If
                 End If
 
-                If isSuccess1 Then
+                If isSuccess Then
                     If _XML.Element_CreateChild(xdoc, "TotalInsuredValue", xBlock, xblockChild) Then
                         If _XML.Element_CreateChild_WithValue(xdoc, "Currency", "USD", xblockChild) Then
-                            isSuccess1 = _XML.Element_CreateChild_WithValue(xdoc, "Amount", objShipment.PackageDetails.DeclaredValue.ToString, xblockChild)
+                            isSuccess = _XML.Element_CreateChild_WithValue(xdoc, "Amount", objShipment.PackageDetails.DeclaredValue.ToString, xblockChild)
                         End If
                     End If
                 End If
 
-                If isSuccess1 Then
+                If isSuccess Then
                     ' With the flags True and False, only package-level types and details are
                     ' written here, with no e-mail.
                     blnReturn = createBlock_SpecialServicesRequested(xdoc, xBlock, objShipment, True, False)
@@ -2074,7 +2074,7 @@ ReturnFault:
         Dim xmlElementEnvelope As Xml.XmlElement
         Dim xblock0 As Xml.XmlElement
 
-        Dim xblockChild_2A As Xml.XmlElement
+        Dim xblockRequestedShipment As Xml.XmlElement
         Dim xblockChild_1 As Xml.XmlElement = Nothing
         Dim xblockChild_2 As Xml.XmlElement = Nothing
         Dim xblockChild_3 As Xml.XmlElement = Nothing
@@ -2099,7 +2099,7 @@ ReturnFault:
         xmlElementEnvelope = CType(xnode.LastChild, System.Xml.XmlElement)
 
         'ProcessShipmentRequest
-        xblockChild_2A = Nothing
+        xblockRequestedShipment = Nothing
         ' The children of RequestedShipment are appended in the order of the calls below, so the
         ' call sequence is the element order of the request: shipper, recipient, payment, special
         ' services, freight, international, label, rate types, master tracking id, package count,
@@ -2122,43 +2122,43 @@ ReturnFault:
         If Not createBlock_Version(xdoc, xblock0, "ship", 3, 0, 0, xblockChild_4) Then GoTo SaveDoc
 
         'RequestedShipment -----------
-        If Not createBlock_RequestedShipment(xdoc, xblock0, objShipment, xblockChild_2A) Then GoTo SaveDoc
+        If Not createBlock_RequestedShipment(xdoc, xblock0, objShipment, xblockRequestedShipment) Then GoTo SaveDoc
 
         'Shipper
-        If Not createBlock_Shipper(xdoc, xblockChild_2A, objShipment, xblockChild_5) Then GoTo SaveDoc
+        If Not createBlock_Shipper(xdoc, xblockRequestedShipment, objShipment, xblockChild_5) Then GoTo SaveDoc
 
         'Recipient
-        If Not createBlock_Recipient(xdoc, xblockChild_2A, objShipment, xblockChild_6) Then GoTo SaveDoc
+        If Not createBlock_Recipient(xdoc, xblockRequestedShipment, objShipment, xblockChild_6) Then GoTo SaveDoc
 
         'ShippingChargesPayment
-        If Not createBlock_ShippingChargesPayment(xdoc, xblockChild_2A, xblockChild_7) Then GoTo SaveDoc
+        If Not createBlock_ShippingChargesPayment(xdoc, xblockRequestedShipment, xblockChild_7) Then GoTo SaveDoc
 
         'Shipment Level SpecialServices - Note: CODDETAIL lies here
-        If Not createBlock_SpecialServicesRequested(xdoc, xblockChild_2A, objShipment, False, True) Then GoTo SaveDoc
+        If Not createBlock_SpecialServicesRequested(xdoc, xblockRequestedShipment, objShipment, False, True) Then GoTo SaveDoc
 
         'ExpressFreightDetail
-        If Not createBlock_ExpressFreightDetail(xdoc, xblockChild_2A, objShipment, xblockChild_8) Then GoTo SaveDoc
+        If Not createBlock_ExpressFreightDetail(xdoc, xblockRequestedShipment, objShipment, xblockChild_8) Then GoTo SaveDoc
 
         'InternationalDetail
-        If Not createBlock_InternationalDetail(xdoc, xblockChild_2A, objShipment, xblockChild_9) Then GoTo SaveDoc
+        If Not createBlock_InternationalDetail(xdoc, xblockRequestedShipment, objShipment, xblockChild_9) Then GoTo SaveDoc
 
         'LabelSpecification
-        If Not createBlock_LabelSpecification(xdoc, xblockChild_2A, xblockChild_10) Then GoTo SaveDoc
+        If Not createBlock_LabelSpecification(xdoc, xblockRequestedShipment, xblockChild_10) Then GoTo SaveDoc
 
         'RateRequestTypes
-        If Not _XML.Element_CreateChild_WithValue(xdoc, "RateRequestTypes", objShipment.RateRequestType, xblockChild_2A) Then GoTo SaveDoc
+        If Not _XML.Element_CreateChild_WithValue(xdoc, "RateRequestTypes", objShipment.RateRequestType, xblockRequestedShipment) Then GoTo SaveDoc
         'MasterTrackingId
-        createComplexType_TrackingId(xdoc, xblockChild_2A, "MasterTrackingId", trackingID, trackingNo)
+        createComplexType_TrackingId(xdoc, xblockRequestedShipment, "MasterTrackingId", trackingID, trackingNo)
 
         'PackageCount
         If 1 < objShipment.PackageCount Then
             ' PackageCount is sent only for multi-package shipments.
-            _XML.Element_CreateChild_WithValue(xdoc, "PackageCount", objShipment.PackageCount.ToString, xblockChild_2A)
+            _XML.Element_CreateChild_WithValue(xdoc, "PackageCount", objShipment.PackageCount.ToString, xblockRequestedShipment)
         End If
 
 
         'RequestedPackages
-        isSuccess = createBlock_RequestedPackages(xdoc, xblockChild_2A, objShipment, packageSequenceNo, xblockChild_11)
+        isSuccess = createBlock_RequestedPackages(xdoc, xblockRequestedShipment, objShipment, packageSequenceNo, xblockChild_11)
 
 
         '----------------
@@ -2731,7 +2731,7 @@ ReturnFault:
 
         Dim isSuccess As Boolean = False
         Dim labelPathFilename As String
-        Dim labelImageType As String = String.Empty
+        Dim encodedLabelImage As String = String.Empty
         Dim pkgSeqNoAdd As String = String.Empty
 
         deliveryDate = String.Empty
@@ -2792,7 +2792,7 @@ ReturnFault:
                     ' looks for a Type and then reads the next Image. A COD_RETURN_LABEL type
                     ' makes that image save as the COD label, and the following pass reads the
                     ' next TrackingNumber into slot 1 before reading its own image.
-                    Dim countType As String = String.Empty
+                    Dim labelType As String = String.Empty
                     Using xreader As New Xml.XmlNodeReader(xdoc)
                         While Not xreader.EOF
                             Dim labelFilename As String
@@ -2804,18 +2804,18 @@ ReturnFault:
                             ' package is Path_SaveDocXML\P100_Label, before the extension is
                             ' added.
                             If 1 < objShipment.PackageCount Then pkgSeqNoAdd = "_" & packageSequenceNo.ToString
-                            ' countType doubles as the state of the loop: empty means look for a
+                            ' labelType doubles as the state of the loop: empty means look for a
                             ' Type, "COD" means the previous image was the COD return label.
-                            If 0 = countType.Length Then
-                                If _XML.NodeReader_GetValueByNodeName(xreader, prefixTag("Type"), countType) Then
-                                    If _Controls.Contains(countType, "COD_RETURN_LABEL") Then
-                                        countType = "COD"
+                            If 0 = labelType.Length Then
+                                If _XML.NodeReader_GetValueByNodeName(xreader, prefixTag("Type"), labelType) Then
+                                    If _Controls.Contains(labelType, "COD_RETURN_LABEL") Then
+                                        labelType = "COD"
                                     Else
-                                        countType = String.Empty
+                                        labelType = String.Empty
                                     End If
                                 End If
                             Else
-                                countType = String.Empty
+                                labelType = String.Empty
 
                                 Dim tempTrackingNo As String = String.Empty
                                 If _XML.NodeReader_GetValueByNodeName(xreader, prefixTag("TrackingNumber"), tempTrackingNo) Then
@@ -2827,7 +2827,7 @@ ReturnFault:
                             labelFilename = String.Format("{0}\{1}_Label{2}{3}", _
                                                           FedEx_Data2XML.Path_SaveDocXML, _
                                                           objShipment.PackageDetails.PackageID, _
-                                                          countType, _
+                                                          labelType, _
                                                           pkgSeqNoAdd)
                             ' The test asks whether "PDF" contains the configured LabelImageType.
                             ' "PDF" gives .pdf, and a type such as "ZPLII" gives .txt.
@@ -2837,8 +2837,8 @@ ReturnFault:
                                 labelPathFilename = String.Format("{0}.txt", labelFilename)
                             End If
 
-                            If _XML.NodeReader_GetValueByNodeName(xreader, prefixTag("Image"), labelImageType) Then
-                                If _Convert.Base64_Decode(labelImageType, labelImage) Then
+                            If _XML.NodeReader_GetValueByNodeName(xreader, prefixTag("Image"), encodedLabelImage) Then
+                                If _Convert.Base64_Decode(encodedLabelImage, labelImage) Then
                                 End If
 
                                 If Not _Files.Creat_File(labelPathFilename, labelImage) Then

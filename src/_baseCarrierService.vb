@@ -194,13 +194,13 @@ Public Class _baseCarrierService
         End Try
     End Function
 
-    Public Overloads Function Read_Surcharges(ByVal serviceABBR As String, ByRef objSurcharges As _baseServiceSurcharge) As Boolean
+    Public Overloads Function Read_Surcharges(ByVal surchargeName As String, ByRef objSurcharges As _baseServiceSurcharge) As Boolean
         Dim objHold As _baseServiceSurcharge
 
         Try
             For sequenceNumber As Integer = 0 To m_SurchargeList.Count - 1
                 objHold = m_SurchargeList(sequenceNumber)
-                If Not objHold Is Nothing AndAlso objHold.Name = serviceABBR Then
+                If Not objHold Is Nothing AndAlso objHold.Name = surchargeName Then
                     objSurcharges = objHold
                     Return True
                 End If

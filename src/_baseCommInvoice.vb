@@ -199,36 +199,36 @@ Public Class _baseCommInvoice
     End Function
 
     ''' <summary>
-    ''' objSurcharges is written only on success. Otherwise the caller's variable is left as it was
+    ''' objItem is written only on success. Otherwise the caller's variable is left as it was
     ''' and the function returns False.
     ''' </summary>
-    Public Overloads Function Read_CommodityItem(ByVal sequenceNumber As Integer, ByRef objSurcharges As _baseCommodities) As Boolean
+    Public Overloads Function Read_CommodityItem(ByVal sequenceNumber As Integer, ByRef objItem As _baseCommodities) As Boolean
 
         Try
             If sequenceNumber <= m_CommoditiesList.Count Then
                 If Not m_CommoditiesList(sequenceNumber - 1) Is Nothing Then
-                    objSurcharges = m_CommoditiesList(sequenceNumber - 1)
+                    objItem = m_CommoditiesList(sequenceNumber - 1)
                     Return True
                 End If
             End If
         Catch aerr As Exception
-            error_DebugPint("2 Read_Surcharges", aerr.Message)
+            error_DebugPint("2 Read_CommodityItem", aerr.Message)
         End Try
     End Function
 
-    Public Overloads Function Read_CommodityItem(ByVal serviceABBR As String, ByRef objItem As _baseCommodities) As Boolean
+    Public Overloads Function Read_CommodityItem(ByVal itemCode As String, ByRef objItem As _baseCommodities) As Boolean
         Dim objHold As _baseCommodities
 
         Try
             For sequenceNumber As Integer = 0 To m_CommoditiesList.Count - 1
                 objHold = m_CommoditiesList(sequenceNumber)
-                If Not objHold Is Nothing AndAlso objHold.Item_Code = serviceABBR Then
+                If Not objHold Is Nothing AndAlso objHold.Item_Code = itemCode Then
                     objItem = objHold
                     Return True
                 End If
             Next
         Catch aerr As Exception
-            error_DebugPint("3 Read_Surcharges", aerr.Message)
+            error_DebugPint("3 Read_CommodityItem", aerr.Message)
         End Try
     End Function
 

@@ -11,7 +11,7 @@ Public Class _baseDryIce
     ''' </summary>
     Public Property Weight() As Long
         Get
-            ' Round
+            ' Round up
             Dim temp As Long = m_Weight
 
             If 0 < (m_Weight - temp) Then
